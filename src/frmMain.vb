@@ -77,11 +77,11 @@ Public Class frmMain
         If isTranseeBoardLocation Then
             locationY = _
             Location.Y + SystemInformation.VerticalResizeBorderThickness _
-             + SystemInformation.CaptionHeight + Location.Y + masuRect.Bottom + 1
+             + SystemInformation.CaptionHeight + Viewer.Top + masuRect.Bottom + 1
 
         Else
             locationY = _
-            (Location.Y + SystemInformation.VerticalResizeBorderThickness + Location.Y + masuRect.Top) _
+            (Location.Y + SystemInformation.VerticalResizeBorderThickness + Viewer.Top + masuRect.Top) _
              - (Viewer.komaSize.Height + (SystemInformation.FixedFrameBorderSize.Height * 2)) _
              + 1
         End If

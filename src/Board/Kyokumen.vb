@@ -165,9 +165,11 @@ Namespace Board
 
             If fromLocation.IsKomaBako Then
             ElseIf fromLocation.IsMochigoma AndAlso (Not toLocation.IsMochigoma) Then
-                ' Skipped when the destination is also a hand, so a hand-to-hand move only adds
-                ' one.
                 Me.Hand(piece.Value) -= 1
+            ElseIf fromLocation.IsMochigoma Then
+                ' A hand-to-hand move carries the value of the receiving side, so it leaves the
+                ' other side's hand.
+                Me.Hand(KomaUtil.OppositeKoma(piece.Value)) -= 1
             ElseIf fromLocation.IsMasu Then
                 Me.SetMasu(fromLocation, Koma.Empty)
             End If

@@ -510,8 +510,10 @@ Namespace Board
 			End If
 
 			' The reachable squares come from the piece value carried by the move, side bit
-			' included, so a gote move uses the mirrored entries 17 to 31.
+			' included, so a gote move uses the mirrored entries 17 to 31. A promoting move
+			' already carries the promoted piece, so it moves as the piece it was.
 			Dim koma As Byte = te.Piece.Value
+			If te.Promote Then koma = CByte(te.Piece.CapturedKomaKind() + te.Which)
 			Dim locations() As KomaLocation = GetToLocation(kyokumen, te.FromLocation, koma)
 			For Each location As KomaLocation In locations
 				If location.Col = te.ToLocation.Col AndAlso location.Row = te.ToLocation.Row Then

@@ -117,7 +117,9 @@ Public Class CSAKifuReader
                 Return flag
             End If
 
-            Dim nullMoveTe As Te = _CSAKifuUtil.StringToNullMove(text, _kifu.LastKyokumen.Turn)
+            ' "%+ILLEGAL_ACTION" and "%-ILLEGAL_ACTION" name their side; other endings take the turn.
+            Dim which As Byte = If(text.StartsWith("%+"), Koma.SENTE, If(text.StartsWith("%-"), Koma.GOTE, _kifu.LastKyokumen.Turn))
+            Dim nullMoveTe As Te = _CSAKifuUtil.StringToNullMove(text, which)
             If nullMoveTe Is Nothing Then
                 Return flag
             End If
@@ -126,7 +128,7 @@ Public Class CSAKifuReader
                 _kifu.InitializeBoard(_firstKyokumen)
             End If
 
-            _kifu.AddMove(nullMoveTe, 0)
+            _kifu.AddMove(nullMoveTe, If(7 < text.Length, _CSAKifuUtil.CSAParseThinkTime(text), 0))
 
         ElseIf text.StartsWith("T") Then
             Dim thinkTimeSum As Integer
@@ -170,14 +172,14 @@ Public Class CSAKifuReader
     End Sub
 
     ''' <summary>
-    ''' Handles "00AL". It overwrites, rather than adds to, hand kinds 1 to 7 of the side given by
-    ''' the offset (0 or 16).
+    ''' Handles "00AL". It adds every piece left in the komabako to hand kinds 1 to 7 of the side
+    ''' given by the offset (0 or 16).
     ''' </summary>
     Private Sub ParseMochigomaAll(ByVal WhichHand As Byte)
         Dim handCounts() As Integer = _firstKyokumen.KomabakoCounts()
         Debug.Assert(7 <= handCounts.Count)
         For komaIndex As Byte = 1 To 7
-            _firstKyokumen.Hand(komaIndex + WhichHand) = handCounts(komaIndex)
+            _firstKyokumen.Hand(komaIndex + WhichHand) += handCounts(komaIndex)
         Next
     End Sub
 

@@ -59,7 +59,8 @@ Public Class KifKifuUtil
             sb.Append(sujiStrArray(te.ToLocation.Col))
             sb.Append(kanjiNumberStrArray(te.ToLocation.Row))
         End If
-        sb.Append(KomaToName(te.Piece.Value))
+        ' A promoting move carries the promoted piece; it is named as the piece that promotes.
+        sb.Append(KomaToName(If(te.Promote, te.Piece.CapturedKomaKind(), te.Piece.Value)))
         If te.Promote Then
             sb.Append("成")
         End If

@@ -589,6 +589,9 @@ Namespace Control.Board
             If boardRect.Contains(e.Location) Then
                 Dim l As ShogiNextMove.Board.KomaLocation = GetKomaPosition(e.Location)
                 Dim masukoma As ShogiNextMove.Board.Koma = kyokumen.GetMasu(l)
+                If masukoma.IsEmpty Then
+                    Return
+                End If
                 Dim koma As New ShogiNextMove.Board.Koma(masukoma.Value)
 
                 koma.Toggle()
