@@ -91,6 +91,7 @@ Public Class frmMain
         If frmpromo.isPromoted Then
             movingValue.Promote = True
         End If
+        frmpromo.Dispose()
     End Sub
     Private Sub rbEdit_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles rbEdit.CheckedChanged
         Me.VisibleControl()

@@ -26,10 +26,10 @@ Public Class frmPromote
 
         '最初に大きな値を入れておけば、リサイズ時に小さい値が入る
         komaPictureBox.Size = New Size(highlightBitmap.Size.Width * 2, highlightBitmap.Height)
-        ' Outer size adds both frame borders and the caption, e.g. a 43x48 highlight gives an
-        ' 86x48 box.
+        ' Outer size adds both frame borders and the tool window's caption, e.g. a 43x48 highlight
+        ' gives an 86x48 box.
         Dim w As Integer = komaPictureBox.Width + SystemInformation.FixedFrameBorderSize.Width * 2
-        Dim h As Integer = komaPictureBox.Height + SystemInformation.CaptionHeight + SystemInformation.FixedFrameBorderSize.Height * 2
+        Dim h As Integer = komaPictureBox.Height + SystemInformation.ToolWindowCaptionHeight + SystemInformation.FixedFrameBorderSize.Height * 2
         Me.Size = New Size(w, h)
         'カーソルがピクチャーボックス内に入る位置になるように設定
         Dim p As New Point(komaPictureBox.Left + komaPictureBox.Width \ 4, komaPictureBox.Top + komaPictureBox.Height \ 2)

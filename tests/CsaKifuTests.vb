@@ -54,6 +54,10 @@ Public Class CsaKifuTests
         Assert.Equal(NullMoveType.TORYO, kifu.MoveList(2).NullMoveType)
         Assert.Equal({12, 7, 3}, kifu.TimeList.ToArray())
         Assert.Equal(Koma.GOTE_OU, kifu.LastKyokumen.GetMasu(5, 2).Value)
+        ' An ending before any turn line starts the record from the position read so far.
+        Dim ended = ReadCsa("PI", "%TORYO")
+        Assert.True(ended.KyokumenList(0).Equals(New Kyokumen()))
+        Assert.Equal(NullMoveType.TORYO, ended.MoveList(0).NullMoveType)
     End Sub
 
     <Fact>

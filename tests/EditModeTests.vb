@@ -68,6 +68,33 @@ Public Class EditModeTests
         Assert.Equal(1, k.KomabakoCounts()(Koma.C_GYOKU))
     End Sub
 
+    ''' <summary>
+    ''' The board control as 初期画面編集 uses it: no Editing handler, so every drag is a free edit.
+    ''' </summary>
+    Private Class MouseViewer
+        Inherits Global.ShogiNextMove.Control.Board.BoardViewer
+
+        Public Sub Drag(from As Drawing.Point, [to] As Drawing.Point)
+            OnMouseDown(New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, from.X, from.Y, 0))
+            OnMouseUp(New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, [to].X, [to].Y, 0))
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub PieceDroppedOnTheBoardBorderGoesToTheSquareBeside()
+        Dim viewer As New MouseViewer() With {.Size = New Drawing.Size(585, 546)}
+        viewer.Initialize()
+        viewer.kyokumen = Position("P+55FU")
+        viewer.DrawCurrentBitmap()
+        Dim center = Function(col As Integer, row As Integer) New Drawing.Point(viewer.GetMasuRect(Loc(col, row)).Left + 20, viewer.GetMasuRect(Loc(col, row)).Top + 20)
+        ' Into the top border above column 6, then into the right border beside row 4.
+        viewer.Drag(center(5, 5), New Drawing.Point(center(6, 1).X, viewer.GetMasuRect(Loc(6, 1)).Top - 5))
+        Assert.Equal(Koma.SENTE_TOKIN, viewer.kyokumen.GetMasu(6, 1).Value)
+        viewer.Drag(center(6, 1), New Drawing.Point(viewer.GetMasuRect(Loc(1, 4)).Right + 5, center(1, 4).Y))
+        Assert.Equal(Koma.SENTE_TOKIN, viewer.kyokumen.GetMasu(1, 4).Value)
+        viewer.Dispose()
+    End Sub
+
     <Fact>
     Public Sub ToggleFlipsThroughPromotionAndSide()
         Dim fu As New Koma(Koma.SENTE_FU)

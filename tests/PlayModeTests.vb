@@ -79,6 +79,9 @@ Public Class PlayModeTests
         Assert.True(New Te(NullMoveType.TORYO, Koma.SENTE).Equals(New Te(NullMoveType.TORYO, Koma.GOTE)))
         Assert.False(New Te(NullMoveType.TORYO, Koma.SENTE).Equals(New Te(NullMoveType.CHUDAN, Koma.SENTE)))
         Assert.False(plain.Equals(New Te(NullMoveType.TORYO, Koma.SENTE)))
+        ' A copy keeps the piece as it was given, promoted or not.
+        Dim flagged As New Te(Loc(2, 8), Loc(2, 3), Koma.SENTE_HISYA, True)
+        Assert.True(New Te(flagged).Equals(flagged))
     End Sub
 
     <Fact>

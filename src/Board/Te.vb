@@ -173,9 +173,8 @@ Namespace Board
                 Me.FromLocation = New KomaLocation(orgTe.FromLocation)
                 Me.ToLocation = New KomaLocation(orgTe.ToLocation)
                 Me.Piece = New Koma(orgTe.Piece.Value)
-                ' Goes through the setter, so a True flag promotes the copied piece if it is not
-                ' already promoted.
-                Me.Promote = orgTe.Promote
+                ' Writes the field directly, so the copy keeps the piece and the flag as they are.
+                Me._promote = orgTe.Promote
                 Me.NullMoveType = NullMoveType.NotNullMove
             Else
                 Me.Piece = orgTe.Piece

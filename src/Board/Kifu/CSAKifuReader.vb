@@ -117,8 +117,9 @@ Public Class CSAKifuReader
                 Return flag
             End If
 
-            ' "%+ILLEGAL_ACTION" and "%-ILLEGAL_ACTION" name their side; other endings take the turn.
-            Dim which As Byte = If(text.StartsWith("%+"), Koma.SENTE, If(text.StartsWith("%-"), Koma.GOTE, _kifu.LastKyokumen.Turn))
+            ' "%+ILLEGAL_ACTION" and "%-ILLEGAL_ACTION" name their side; other endings take the turn,
+            ' from the first position while no turn line has created the board.
+            Dim which As Byte = If(text.StartsWith("%+"), Koma.SENTE, If(text.StartsWith("%-"), Koma.GOTE, If(_kifu.hasKyokumen, _kifu.LastKyokumen, _firstKyokumen).Turn))
             Dim nullMoveTe As Te = _CSAKifuUtil.StringToNullMove(text, which)
             If nullMoveTe Is Nothing Then
                 Return flag

@@ -115,6 +115,7 @@ Namespace Control.Board
         ''' CurrentBitmapを作る
         ''' </summary>
         Public Sub DrawCurrentBitmap()
+            If _currentBitmap Is Nothing = False Then _currentBitmap.Dispose()
             _currentBitmap = New Bitmap(Me.Width, Me.Height)
             Dim g As Graphics = Graphics.FromImage(_currentBitmap)
 
@@ -158,6 +159,7 @@ Namespace Control.Board
                 Next
             End If
 
+            g.Dispose()
             Invalidate()
         End Sub
         Private Sub DrawMochigoma(ByVal g As Graphics, ByVal komaValue As Byte, ByVal komaCount As Int32)
@@ -191,6 +193,7 @@ Namespace Control.Board
             Dim komaBitmap As Bitmap = imageLoader.GetKomaImage(komaValue)
             g.DrawImage(komaBitmap, mochigomaRect)
             g.DrawString(KomaCount.ToString(), komaNameFont, Brushes.Black, stringRect, strFormat)
+            komaNameFont.Dispose()
 
         End Sub
 
@@ -449,18 +452,20 @@ Namespace Control.Board
             Dim col As Int32 = 0, row As Int32 = 0
             Dim pos As Int32 = 0
 
-            ' Columns are counted from the right edge, matching GetMasuRect. A point in the border
-            ' yields a negative offset, leaving 0, which is then clamped to 1.
+            ' Columns are counted from the right edge, matching GetMasuRect. A point in the right
+            ' or top border yields a negative offset for that axis alone, which is then clamped.
             pos = boardRect.Right - 13 - mousePt.X
             row = mousePt.Y - (boardRect.Top + 11)
 
-            If 0 <= pos AndAlso 0 <= row Then
+            If 0 <= pos Then
                 col = pos \ komaSize.Width + 1
+            End If
+            If 0 <= row Then
                 row = row \ komaSize.Height + 1
-                If IsBoardViewRotated Then
-                    col = 10 - col
-                    row = 10 - row
-                End If
+            End If
+            If IsBoardViewRotated Then
+                col = 10 - col
+                row = 10 - row
             End If
             ' Clamping keeps the result in 1..9, so clicks on the board border map to an edge
             ' square.
@@ -640,9 +645,9 @@ Namespace Control.Board
                 If masu.IsEmpty() = False Then
                     Dim b As Bitmap = imageLoader.GetKomaImage(masu.Value)
                     g.DrawImage(b, r)
-                    g.Dispose()
                     Invalidate(r)
                 End If
+                g.Dispose()
 
             ElseIf senteKomadaiRect.Contains(p) Then
                 l = ShogiNextMove.Board.KomaLocation.Mochigoma()
