@@ -62,19 +62,19 @@ Namespace Board
         End Function
 
         Public Sub ToggleTurn()
-            If Me.Turn = 0 Then
-                Me.Turn = 16
+            If Me.Turn = Koma.SENTE Then
+                Me.Turn = Koma.GOTE
             Else
-                Me.Turn = 0
+                Me.Turn = Koma.SENTE
             End If
         End Sub
 
         Public Function IsSente() As Boolean
-            Return Me.Turn = 0
+            Return Me.Turn = Koma.SENTE
         End Function
 
         Public Function IsGote() As Boolean
-            Return Me.Turn = 16
+            Return Me.Turn = Koma.GOTE
         End Function
 
         Public Function GetMasu(col As Integer, row As Integer) As Koma
@@ -217,9 +217,9 @@ Namespace Board
             v(9) = 1
 
             ' Hands hold only kinds 1 to 7, so indexes 8 and 9 are reduced by the board alone.
-            For b As Byte = 1 To 7
-                v(b) -= Me.Hand(CByte(b + 0))
-                v(b) -= Me.Hand(CByte(b + 16))
+            For b As Byte = Koma.C_MOCHIGOMA_MIN To Koma.C_MOCHIGOMA_MAX
+                v(b) -= Me.Hand(b + Koma.SENTE)
+                v(b) -= Me.Hand(b + Koma.GOTE)
             Next
 
             '盤上の駒
@@ -295,7 +295,7 @@ Namespace Board
                 For row As Integer = 1 To 9
                     Dim l = New KomaLocation(col, row)
                     Dim m = kyokumen.GetMasu(l)
-                    If m.KomaKindGyokuToOu = 8 Then
+                    If m.KomaKindGyokuToOu = Koma.C_OU Then
                         If m.IsSente Then
                             senteCount += 1
                         End If
@@ -317,10 +317,10 @@ Namespace Board
         '二歩検査
         Public Shared Function IsNifu(kyokumen As Kyokumen) As Boolean
             For col As Integer = 1 To 9
-                If IsNifuInCol(kyokumen, col, 1) Then
+                If IsNifuInCol(kyokumen, col, Koma.SENTE_FU) Then
                     Return True
                 End If
-                If IsNifuInCol(kyokumen, col, 17) Then
+                If IsNifuInCol(kyokumen, col, Koma.GOTE_FU) Then
                     Return True
                 End If
             Next

@@ -232,24 +232,24 @@ Namespace Board
         End Function
 
         ''' <summary>
-        ''' Checks exact values on the last rows: 1 and 2 on row 1, and 3 on rows 1 or 2. For gote,
-        ''' 17 and 18 are checked on row 9, and 19 on rows 8 or 9. ToLocation is not checked for
-        ''' being a square.
+        ''' Checks exact values on the last rows: SENTE_FU and SENTE_KYO on row 1, and SENTE_KEI on
+        ''' rows 1 or 2. For gote, GOTE_FU and GOTE_KYO are checked on row 9, and GOTE_KEI on rows 8
+        ''' or 9. ToLocation is not checked for being a square.
         ''' </summary>
         Public Function MustPromote() As Boolean
-            If (Me.Piece.Value = 1 OrElse 2 = Me.Piece.Value) AndAlso Me.ToLocation.Row = 1 Then
+            If (Me.Piece.Value = Koma.SENTE_FU OrElse Koma.SENTE_KYO = Me.Piece.Value) AndAlso Me.ToLocation.Row = 1 Then
                 Return True
             End If
 
-            If (3 = Me.Piece.Value) AndAlso (Me.ToLocation.Row = 2 OrElse Me.ToLocation.Row = 1) Then
+            If (Koma.SENTE_KEI = Me.Piece.Value) AndAlso (Me.ToLocation.Row = 2 OrElse Me.ToLocation.Row = 1) Then
                 Return True
             End If
 
-            If (17 = Me.Piece.Value OrElse 18 = Me.Piece.Value) AndAlso Me.ToLocation.Row = 9 Then
+            If (Koma.GOTE_FU = Me.Piece.Value OrElse Koma.GOTE_KYO = Me.Piece.Value) AndAlso Me.ToLocation.Row = 9 Then
                 Return True
             End If
 
-            If (19 = Me.Piece.Value) AndAlso (Me.ToLocation.Row = 8 OrElse ToLocation.Row = 9) Then
+            If (Koma.GOTE_KEI = Me.Piece.Value) AndAlso (Me.ToLocation.Row = 8 OrElse ToLocation.Row = 9) Then
                 Return True
             End If
             Return False

@@ -80,13 +80,13 @@ Public Class CSAKifuReader
         ElseIf text = "+" AndAlso _kifu.KyokumenList.Count = 0 Then
             ' 0 means sente and 16 means gote. The same 16 is the offset added to a piece value
             ' for gote pieces.
-            _firstKyokumen.Turn = 0
+            _firstKyokumen.Turn = Koma.SENTE
             _kifu.InitializeBoard(_firstKyokumen)
 
             flag = True
 
         ElseIf text = "-" AndAlso _kifu.KyokumenList.Count = 0 Then
-            _firstKyokumen.Turn = 16
+            _firstKyokumen.Turn = Koma.GOTE
             _kifu.InitializeBoard(_firstKyokumen)
 
             flag = True
@@ -179,7 +179,7 @@ Public Class CSAKifuReader
     Private Sub ParseMochigomaAll(ByVal WhichHand As Byte)
         Dim handCounts() As Integer = _firstKyokumen.KomabakoCounts()
         Debug.Assert(7 <= handCounts.Count)
-        For komaIndex As Byte = 1 To 7
+        For komaIndex As Byte = Koma.C_MOCHIGOMA_MIN To Koma.C_MOCHIGOMA_MAX
             _firstKyokumen.Hand(komaIndex + WhichHand) += handCounts(komaIndex)
         Next
     End Sub
@@ -227,12 +227,12 @@ Public Class CSAKifuReader
     ''' </summary>
     Private Function WhichStartWith(ByVal text As String) As Byte
         If text.StartsWith("P+") Then
-            Return 0
+            Return Koma.SENTE
         ElseIf text.StartsWith("P-") Then
-            Return 16
+            Return Koma.GOTE
         Else
             Debug.Assert(False)
-            Return 0
+            Return Koma.SENTE
         End If
     End Function
 

@@ -53,10 +53,10 @@ Public Class CSAKifuUtil
 
         Dim currentTurn As Byte
         If line.StartsWith("+") Then
-            currentTurn = 0
+            currentTurn = Koma.SENTE
 
         ElseIf line.StartsWith("-") Then
-            currentTurn = 16
+            currentTurn = Koma.GOTE
         Else
             Debug.Assert(False)
         End If
@@ -85,7 +85,7 @@ Public Class CSAKifuUtil
 
 
         '駒が成る場合.
-        If komaValue = KomaUtil.KomaKind(8) Then
+        If komaValue = Koma.C_OU Then
             '盤面の駒をセット.
             komaValue = preKoma.Value
         End If

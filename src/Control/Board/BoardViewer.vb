@@ -136,7 +136,7 @@ Namespace Control.Board
             Dim mochigoma As Int32
             ' Hand kinds are 1 to 7. Sente uses the kind as its value and gote uses kind + 16. The
             ' default indexer gives sente's count.
-            For col As Byte = 1 To 7
+            For col As Byte = ShogiNextMove.Board.Koma.C_MOCHIGOMA_MIN To ShogiNextMove.Board.Koma.C_MOCHIGOMA_MAX
                 mochigoma = kyokumen(col)
                 If mochigoma > 0 Then
                     DrawMochigoma(g, col, mochigoma)
@@ -144,7 +144,7 @@ Namespace Control.Board
 
                 mochigoma = kyokumen.GoteHand(col)
                 If mochigoma > 0 Then
-                    DrawMochigoma(g, CByte(col + 16), mochigoma)
+                    DrawMochigoma(g, col + ShogiNextMove.Board.Koma.GOTE, mochigoma)
                 End If
             Next
 
@@ -152,7 +152,7 @@ Namespace Control.Board
                 Dim komabako As Int32()
                 komabako = kyokumen.KomabakoCounts()
                 ' Komabako counts are indexed by value 1 to 9; index 0 is never drawn.
-                For col As Byte = 1 To 9
+                For col As Byte = ShogiNextMove.Board.Koma.C_KOMABAKO_MIN To ShogiNextMove.Board.Koma.C_KOMABAKO_MAX
                     If 0 < komabako(col) Then
                         DrawKomabako(g, col, komabako(col))
                     End If
@@ -342,7 +342,7 @@ Namespace Control.Board
 
             ElseIf goteKomadaiRect.Contains(p) Then
                 ol = ShogiNextMove.Board.KomaLocation.Mochigoma()
-                komaValue = ShogiNextMove.Board.KomaUtil.CapturedKomaKind(moveKomaInfo.MovingKoma) + 16
+                komaValue = ShogiNextMove.Board.KomaUtil.CapturedKomaKind(moveKomaInfo.MovingKoma) + ShogiNextMove.Board.Koma.GOTE
                 If goteKomadaiRect.Contains(moveKomaInfo.MouseDownPt) Then
                     Return Nothing
                 End If
@@ -365,13 +365,13 @@ Namespace Control.Board
             End If
 
             ' Kind 8 never goes into a hand.
-            If ol.IsMochigoma AndAlso ShogiNextMove.Board.KomaUtil.KomaKindGyokuToOu(komaValue) = 8 Then
+            If ol.IsMochigoma AndAlso ShogiNextMove.Board.KomaUtil.KomaKindGyokuToOu(komaValue) = ShogiNextMove.Board.Koma.C_OU Then
                 Return Nothing
             End If
             If ol.IsMasu Then
                 masu = kyokumen.GetMasu(ol)
                 ' A drop onto a square holding kind 8 is refused.
-                If masu.KomaKindGyokuToOu() = 8 Then
+                If masu.KomaKindGyokuToOu() = ShogiNextMove.Board.Koma.C_OU Then
                     Return Nothing
                 End If
             End If
@@ -685,10 +685,9 @@ Namespace Control.Board
 
             If l Is Nothing = False AndAlso (masu.IsEmpty = False) Then
                 moveKomaInfo.MovingKoma = masu.Value
-                ' A value of 8 taken from the komabako is stored as 24, that is 8 plus the gote
-                ' offset of 16.
-                If l.IsKomaBako AndAlso masu.Value = 8 Then
-                    moveKomaInfo.MovingKoma = 24
+                ' A SENTE_OU taken from the komabako is stored as GOTE_OU.
+                If l.IsKomaBako AndAlso masu.Value = ShogiNextMove.Board.Koma.SENTE_OU Then
+                    moveKomaInfo.MovingKoma = ShogiNextMove.Board.Koma.GOTE_OU
                 End If
                 moveKomaInfo.IsValidPosition = True
                 moveKomaInfo.MovingKomaPrevRect = MakeMovingBackBitmap(l, masu.Value)
@@ -719,7 +718,7 @@ Namespace Control.Board
                 End If
             End If
 
-            Return mochigomaKomaValue + 0
+            Return mochigomaKomaValue + ShogiNextMove.Board.Koma.SENTE
         End Function
 
         ''' <summary>
@@ -737,7 +736,7 @@ Namespace Control.Board
                 Debug.Assert((1 <= mochigomaKomaValue) AndAlso (mochigomaKomaValue < (0 + 7 + 1)))
             End If
 
-            Return mochigomaKomaValue + 16
+            Return mochigomaKomaValue + ShogiNextMove.Board.Koma.GOTE
         End Function
 
         Public Function GetKomabakoKomaValue(ByVal mousePt As Point) As Byte
