@@ -73,42 +73,42 @@ Public Class ImageLoader
         Dim myAssembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
         ' The streams are not closed, because a Bitmap made from a stream needs that stream
         ' for as long as the bitmap is used.
-        _boardBitmap = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.ban.png")))
-        _masuBitmap = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.masu.png")))
-        _rotatedMasuBitmap = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.rotatedMasu.png")))
-        _highLightBitmap = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.highlightRed.png")))
+        _boardBitmap = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.ban.png"))
+        _masuBitmap = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.masu.png"))
+        _rotatedMasuBitmap = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.rotatedMasu.png"))
+        _highLightBitmap = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.highlightRed.png"))
 
-        _komaBitmap(Board.Koma.SENTE_FU) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteFu.png")))
-        _komaBitmap(Board.Koma.SENTE_KYO) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteKyo.png")))
-        _komaBitmap(Board.Koma.SENTE_KEI) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteKei.png")))
-        _komaBitmap(Board.Koma.SENTE_GIN) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteGin.png")))
-        _komaBitmap(Board.Koma.SENTE_KIN) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteKin.png")))
-        _komaBitmap(Board.Koma.SENTE_KAKU) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteKaku.png")))
-        _komaBitmap(Board.Koma.SENTE_HISYA) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteHisha.png")))
-        _komaBitmap(Board.Koma.SENTE_TOKIN) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteTo.png")))
-        _komaBitmap(Board.Koma.SENTE_NARI_KYO) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteNKyo.png")))
-        _komaBitmap(Board.Koma.SENTE_NARI_KEI) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteNKei.png")))
-        _komaBitmap(Board.Koma.SENTE_NARI_GIN) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteNGin.png")))
-        _komaBitmap(Board.Koma.SENTE_OU) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteOu.png")))
-        _komaBitmap(Board.Koma.SENTE_UMA) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteUma.png")))
-        _komaBitmap(Board.Koma.SENTE_RYU) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteRyu.png")))
-        _komaBitmap(Board.Koma.SENTE_GYOKU) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteGyoku.png")))
+        _komaBitmap(Board.Koma.SENTE_FU) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteFu.png"))
+        _komaBitmap(Board.Koma.SENTE_KYO) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteKyo.png"))
+        _komaBitmap(Board.Koma.SENTE_KEI) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteKei.png"))
+        _komaBitmap(Board.Koma.SENTE_GIN) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteGin.png"))
+        _komaBitmap(Board.Koma.SENTE_KIN) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteKin.png"))
+        _komaBitmap(Board.Koma.SENTE_KAKU) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteKaku.png"))
+        _komaBitmap(Board.Koma.SENTE_HISYA) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteHisha.png"))
+        _komaBitmap(Board.Koma.SENTE_TOKIN) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteTo.png"))
+        _komaBitmap(Board.Koma.SENTE_NARI_KYO) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteNKyo.png"))
+        _komaBitmap(Board.Koma.SENTE_NARI_KEI) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteNKei.png"))
+        _komaBitmap(Board.Koma.SENTE_NARI_GIN) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteNGin.png"))
+        _komaBitmap(Board.Koma.SENTE_OU) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteOu.png"))
+        _komaBitmap(Board.Koma.SENTE_UMA) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteUma.png"))
+        _komaBitmap(Board.Koma.SENTE_RYU) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteRyu.png"))
+        _komaBitmap(Board.Koma.SENTE_GYOKU) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.senteGyoku.png"))
 
-        _komaBitmap(Board.Koma.GOTE_FU) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteFu.png")))
-        _komaBitmap(Board.Koma.GOTE_KYO) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteKyo.png")))
-        _komaBitmap(Board.Koma.GOTE_KEI) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteKei.png")))
-        _komaBitmap(Board.Koma.GOTE_GIN) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteGin.png")))
-        _komaBitmap(Board.Koma.GOTE_KIN) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteKin.png")))
-        _komaBitmap(Board.Koma.GOTE_KAKU) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteKaku.png")))
-        _komaBitmap(Board.Koma.GOTE_HISYA) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteHisha.png")))
-        _komaBitmap(Board.Koma.GOTE_TOKIN) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteTo.png")))
-        _komaBitmap(Board.Koma.GOTE_NARI_KYO) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteNKyo.png")))
-        _komaBitmap(Board.Koma.GOTE_NARI_KEI) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteNKei.png")))
-        _komaBitmap(Board.Koma.GOTE_NARI_GIN) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteNGin.png")))
-        _komaBitmap(Board.Koma.GOTE_GYOKU) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteGyoku.png")))
-        _komaBitmap(Board.Koma.GOTE_UMA) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteUma.png")))
-        _komaBitmap(Board.Koma.GOTE_RYU) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteRyu.png")))
-        _komaBitmap(Board.Koma.GOTE_OU) = New Bitmap((myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteOu.png")))
+        _komaBitmap(Board.Koma.GOTE_FU) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteFu.png"))
+        _komaBitmap(Board.Koma.GOTE_KYO) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteKyo.png"))
+        _komaBitmap(Board.Koma.GOTE_KEI) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteKei.png"))
+        _komaBitmap(Board.Koma.GOTE_GIN) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteGin.png"))
+        _komaBitmap(Board.Koma.GOTE_KIN) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteKin.png"))
+        _komaBitmap(Board.Koma.GOTE_KAKU) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteKaku.png"))
+        _komaBitmap(Board.Koma.GOTE_HISYA) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteHisha.png"))
+        _komaBitmap(Board.Koma.GOTE_TOKIN) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteTo.png"))
+        _komaBitmap(Board.Koma.GOTE_NARI_KYO) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteNKyo.png"))
+        _komaBitmap(Board.Koma.GOTE_NARI_KEI) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteNKei.png"))
+        _komaBitmap(Board.Koma.GOTE_NARI_GIN) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteNGin.png"))
+        _komaBitmap(Board.Koma.GOTE_GYOKU) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteGyoku.png"))
+        _komaBitmap(Board.Koma.GOTE_UMA) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteUma.png"))
+        _komaBitmap(Board.Koma.GOTE_RYU) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteRyu.png"))
+        _komaBitmap(Board.Koma.GOTE_OU) = New Bitmap(myAssembly.GetManifestResourceStream("ShogiNextMove.images.goteOu.png"))
     End Sub
 
     ''' <summary>
@@ -135,13 +135,13 @@ Public Class ImageLoader
 
         ' A code above 40 throws IndexOutOfRangeException, even in the rotated view. An
         ' unfilled code returns Nothing.
-        tmpBitmap = _komaBitmap(CInt(koma))
+        tmpBitmap = _komaBitmap(koma)
 
         ' In the rotated view, the image for the code from Board.KomaUtil.OppositeKoma
         ' replaces the first lookup.
         If _isBoardViewRotated Then
             koma = Board.KomaUtil.OppositeKoma(koma)
-            tmpBitmap = _komaBitmap(CInt(koma))
+            tmpBitmap = _komaBitmap(koma)
         End If
 
         Return tmpBitmap

@@ -183,7 +183,7 @@ Namespace Board
                 If Not cap.IsEmpty Then
                     ' The captured piece goes to the hand of te.Which, the moving side, not to the
                     ' side it belonged to.
-                    Me.Hand(CByte(cap.CapturedKomaKind + te.Which)) += 1
+                    Me.Hand(cap.CapturedKomaKind + te.Which) += 1
                 End If
                 ' te.Piece is placed as it stands; te.Promote is not read here.
                 Me.SetMasu(toLocation, piece)

@@ -513,7 +513,7 @@ Namespace Board
 			' included, so a gote move uses the mirrored entries 17 to 31. A promoting move
 			' already carries the promoted piece, so it moves as the piece it was.
 			Dim koma As Byte = te.Piece.Value
-			If te.Promote Then koma = CByte(te.Piece.CapturedKomaKind() + te.Which)
+			If te.Promote Then koma = te.Piece.CapturedKomaKind() + te.Which
 			Dim locations() As KomaLocation = GetToLocation(kyokumen, te.FromLocation, koma)
 			For Each location As KomaLocation In locations
 				If location.Col = te.ToLocation.Col AndAlso location.Row = te.ToLocation.Row Then
@@ -653,7 +653,7 @@ Namespace Board
 			' C_KAKU.
 			Dim normalKoma As Byte() = New Byte() {Koma.SENTE, Koma.C_FU, Koma.C_KYO, Koma.C_KEI, Koma.C_GIN, Koma.C_KIN, Koma.C_KAKU, Koma.C_HISYA, Koma.C_OU, Koma.C_GYOKU, Koma.C_FU, Koma.C_KYO, Koma.C_KEI, Koma.C_GIN, Koma.C_KAKU, Koma.C_HISYA}
 			Dim komaWhich As Byte = Which(komaValue)
-			Return normalKoma(CType(komaValue - komaWhich, Byte))
+			Return normalKoma(komaValue - komaWhich)
 		End Function
 
 		''' <summary>
@@ -700,7 +700,7 @@ Namespace Board
 		''' <remarks></remarks>
 		Public Shared Function IsSente(ByVal komaValue As Byte) As Boolean
 			' Empty (0) counts as sente here.
-			Return CBool(komaValue < Koma.GOTE)
+			Return komaValue < Koma.GOTE
 		End Function
 
 		''' <summary>
@@ -710,7 +710,7 @@ Namespace Board
 		''' <returns></returns>
 		''' <remarks></remarks>
 		Public Shared Function IsGote(ByVal komaValue As Byte) As Boolean
-			Return CBool(komaValue >= Koma.GOTE)
+			Return komaValue >= Koma.GOTE
 		End Function
 
 		''' <summary>
@@ -722,7 +722,7 @@ Namespace Board
 		Public Shared Function KomaKind(ByVal komaValue As Byte) As Byte
 
 			If IsGote(komaValue) Then
-				Return CType(komaValue - Koma.GOTE, Byte)
+				Return komaValue - Koma.GOTE
 			End If
 			Return komaValue
 
@@ -760,9 +760,9 @@ Namespace Board
 		Public Shared Function OppositeKoma(ByVal komaValue As Byte) As Byte
 			' Only the side bit is flipped, so 0 becomes &H10, which is not a piece.
 			If komaValue >= Koma.GOTE Then
-				Return CType(komaValue - Koma.GOTE, Byte)
+				Return komaValue - Koma.GOTE
 			End If
-			Return CType(komaValue + Koma.GOTE, Byte)
+			Return komaValue + Koma.GOTE
 		End Function
 
 		''' <summary>

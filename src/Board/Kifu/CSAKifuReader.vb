@@ -212,9 +212,9 @@ Public Class CSAKifuReader
                     Exit Sub
                 End If
                 If masu.IsMochigoma Then
-                    _firstKyokumen.Hand(CByte(komaValue + currentMode)) += 1
+                    _firstKyokumen.Hand(komaValue + currentMode) += 1
                 Else
-                    _firstKyokumen.SetMasu(masu, New Koma(CByte(komaValue + currentMode)))
+                    _firstKyokumen.SetMasu(masu, New Koma(komaValue + currentMode))
                 End If
             End If
 

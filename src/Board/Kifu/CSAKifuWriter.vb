@@ -24,15 +24,12 @@ Public Class CSAKifuWriter
             _firstKyokumen = kifu.KyokumenList(0)
         End If
 
-        Dim result As String
-
         Dim kifuStr As String = "V2.2" & Environment.NewLine
         kifuStr &= "N+" & _kifu.SenteName & Environment.NewLine
         kifuStr &= "N-" & _kifu.GoteName & Environment.NewLine
 
         If _kifu.KyokumenList.Count = 0 Then
-            result = kifuStr
-            Return result
+            Return kifuStr
         End If
 
         Dim handicap As Teaiwari = GetTeaiwari(_kifu.KyokumenList(0))
@@ -62,8 +59,7 @@ Public Class CSAKifuWriter
 
         Next index
 
-        result = kifuStr
-        Return result
+        Return kifuStr
     End Function
 
     Public Function GetTeaiwariCSAString(ByVal teaiwari As Teaiwari) As String
@@ -219,7 +215,6 @@ Public Class CSAKifuWriter
     Public Function MoveToCSAString(ByVal te As Te) As String
         Dim from As String = LocationToCSAString(te.FromLocation)
         Dim toLocation As String = LocationToCSAString(te.ToLocation)
-        Dim piece As Byte = te.KomaKind
         Dim pieceStr As String = _CSAKifuUtil.KomaToName(te.KomaKind)
         Return from & toLocation & pieceStr
     End Function

@@ -45,7 +45,7 @@ Public Class KifKifuUtil
     End Property
 
 #Region "着手 => KIF文字列"
-    Public Function MoveToString(ByVal te As Te, ByVal prevTe As Te) As [String]
+    Public Function MoveToString(ByVal te As Te, ByVal prevTe As Te) As String
 
         Dim sb As New System.Text.StringBuilder
 

@@ -86,7 +86,6 @@ Namespace Control.Board
         ''' BaseBitmapを作る
         ''' </summary>
         Public Sub MakeBaseBitmap()
-            Dim rect As New Size(komaSize.Width + 28, komaSize.Height * 7 + 11)
             ' The bitmaps take the control's size at call time; anything laid out beyond it is
             ' clipped.
             _movingBackBitmap = New Bitmap(Me.Width, Me.Height)
@@ -217,7 +216,6 @@ Namespace Control.Board
 
         Private ReadOnly Property boardRect() As Rectangle
             Get
-                Dim goteKomadaiRect As Rectangle = Me.goteKomadaiRect
                 Return New Rectangle(goteKomadaiRect.Right + 10, 3, imageLoader.BoardBitmap.Width, imageLoader.BoardBitmap.Height)
             End Get
         End Property
@@ -425,8 +423,7 @@ Namespace Control.Board
                 DrawMochigoma(g, komaValue, c - 1)
                 Dim komaRect As Rectangle = GetMochigomaRect(komaValue)
                 Dim stringRect As New Rectangle(komaRect.Right, komaRect.Top, 28, komaRect.Height)
-                Dim unionRect = Rectangle.Union(komaRect, stringRect)
-                rect = unionRect
+                rect = Rectangle.Union(komaRect, stringRect)
 
             ElseIf l.IsKomaBako Then
                 Dim c As Int32
@@ -434,8 +431,7 @@ Namespace Control.Board
                 DrawKomabako(g, komaValue, c - 1)
                 Dim komaRect As Rectangle = GetKomabakoRect(komaValue)
                 Dim stringRect As New Rectangle(komaRect.Left, komaRect.Bottom, komaRect.Width, 24)
-                Dim unionRect = Rectangle.Union(komaRect, stringRect)
-                rect = unionRect
+                rect = Rectangle.Union(komaRect, stringRect)
 
             End If
             g.Dispose()
