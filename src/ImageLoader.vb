@@ -122,7 +122,7 @@ Public Class ImageLoader
     ''' <summary>
     ''' 盤面を回転するかどうか
     ''' </summary>
-    Public Sub SetBoardBiewRotated(ByVal isBoardViewRotated As Boolean)
+    Public Sub SetBoardViewRotated(ByVal isBoardViewRotated As Boolean)
         ' Takes effect on the next MasuBitmap or GetKomaImage call; no images are reloaded.
         _isBoardViewRotated = isBoardViewRotated
     End Sub

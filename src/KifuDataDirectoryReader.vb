@@ -55,9 +55,9 @@ Public Class KifuDataDirectoryReader
         ' Call only when hasNextFile is True; Debug.Assert is removed in release builds.
         Debug.Assert(_fileIndex < _file.Length)
         Using file As New System.IO.StreamReader(_file(_fileIndex), System.Text.Encoding.GetEncoding("shift_jis"))
-            Dim sfen As String = file.ReadToEnd()
+            Dim kifuStr As String = file.ReadToEnd()
             Dim kifuReader As New Board.Kifu.CSAKifuReader()
-            kifu = kifuReader.ReadCSAString(sfen)
+            kifu = kifuReader.ReadCSAString(kifuStr)
         End Using
         ' Only reached after a successful read, so a file that fails to parse is retried, not
         ' skipped.

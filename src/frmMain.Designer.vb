@@ -22,7 +22,7 @@ Partial Class frmMain
     'コード エディターを使って変更しないでください。
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Dim ValidateRule1 As ShogiNextMove.Board.Kyokumen = New ShogiNextMove.Board.Kyokumen()
+        Dim Kyokumen1 As ShogiNextMove.Board.Kyokumen = New ShogiNextMove.Board.Kyokumen()
         Me.btnAnswer = New System.Windows.Forms.Button()
         Me.btnNextQuestion = New System.Windows.Forms.Button()
         Me.gbMode = New System.Windows.Forms.GroupBox()
@@ -33,7 +33,7 @@ Partial Class frmMain
         Me.gbEditMode = New System.Windows.Forms.GroupBox()
         Me.rbNextMove = New System.Windows.Forms.RadioButton()
         Me.rbFirstKyokumen = New System.Windows.Forms.RadioButton()
-        Me.KifuSavefileDaialog = New System.Windows.Forms.SaveFileDialog()
+        Me.KifuSaveFileDialog = New System.Windows.Forms.SaveFileDialog()
         Me.MenuStrip1 = New System.Windows.Forms.MenuStrip()
         Me.FirstKyokumenToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.HirateToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
@@ -185,8 +185,8 @@ Partial Class frmMain
         '
         Me.Viewer.IsBoardViewRotated = False
         Me.Viewer.KomabakoVisible = False
-        ValidateRule1.Comment = Nothing
-        Me.Viewer.kyokumen = ValidateRule1
+        Kyokumen1.Comment = Nothing
+        Me.Viewer.kyokumen = Kyokumen1
         Me.Viewer.Location = New System.Drawing.Point(0, 33)
         Me.Viewer.Name = "Viewer"
         Me.Viewer.Size = New System.Drawing.Size(585, 546)
@@ -232,7 +232,7 @@ Partial Class frmMain
     Friend WithEvents gbEditMode As System.Windows.Forms.GroupBox
     Friend WithEvents rbNextMove As System.Windows.Forms.RadioButton
     Friend WithEvents rbFirstKyokumen As System.Windows.Forms.RadioButton
-    Friend WithEvents KifuSavefileDaialog As System.Windows.Forms.SaveFileDialog
+    Friend WithEvents KifuSaveFileDialog As System.Windows.Forms.SaveFileDialog
     Friend WithEvents MenuStrip1 As System.Windows.Forms.MenuStrip
     Friend WithEvents FirstKyokumenToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents HirateToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem

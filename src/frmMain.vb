@@ -4,7 +4,7 @@ Public Class frmMain
     Private _kifuDataDirectoryReader As KifuDataDirectoryReader
     Private _editKifu As ShogiNextMove.Board.Kifu.Kifu
 
-    Private closePoint As Integer = 0
+    Private score As Integer = 0
     Private _isLoaded As Boolean = False
     Private Sub frmMain_Load(sender As System.Object, e As System.EventArgs) Handles Me.Load
         Viewer.IsBoardViewRotated = False
@@ -72,9 +72,9 @@ Public Class frmMain
         Dim locationY As Integer
         ' Same precedence: unrotated with Row < 5, or rotated with Row > 5. Row 5 is false either
         ' way, so its popup goes above the square.
-        Dim isTranseeBoardLocation As Boolean = Not Viewer.IsBoardViewRotated AndAlso movingValue.ToLocation.Row < 5 _
+        Dim isInUpperHalf As Boolean = Not Viewer.IsBoardViewRotated AndAlso movingValue.ToLocation.Row < 5 _
                                                 OrElse Viewer.IsBoardViewRotated AndAlso movingValue.ToLocation.Row > 5
-        If isTranseeBoardLocation Then
+        If isInUpperHalf Then
             locationY = _
             Location.Y + SystemInformation.VerticalResizeBorderThickness _
              + SystemInformation.CaptionHeight + Viewer.Top + masuRect.Bottom + 1
@@ -182,8 +182,8 @@ Public Class frmMain
             ' verdict.
             If e.MovingValue.Equals(_kifuDataDirectoryReader.Moving) Then
                 lblDecision.Text = "正解"
-                closePoint += 1
-                lblPoint.Text = String.Format("得点:{0}/{1}", closePoint, _kifuDataDirectoryReader.Count)
+                score += 1
+                lblPoint.Text = String.Format("得点:{0}/{1}", score, _kifuDataDirectoryReader.Count)
                 _kifuDataDirectoryReader.NextKyokumen()
             Else
                 lblDecision.Text = "不正解"
@@ -203,10 +203,10 @@ Public Class frmMain
             Viewer.DrawCurrentBitmap()
         Else
             _editKifu.AddMove(NextMoveValue, 0)
-            KifuSavefileDaialog.InitialDirectory = _kifuDataDirectoryReader.dirName
-            KifuSavefileDaialog.Filter = "csa棋譜ファイル(*.csa)|*.csa"
-            If KifuSavefileDaialog.ShowDialog = Windows.Forms.DialogResult.OK Then
-                _kifuDataDirectoryReader.Write(_editKifu, KifuSavefileDaialog.FileName)
+            KifuSaveFileDialog.InitialDirectory = _kifuDataDirectoryReader.dirName
+            KifuSaveFileDialog.Filter = "csa棋譜ファイル(*.csa)|*.csa"
+            If KifuSaveFileDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
+                _kifuDataDirectoryReader.Write(_editKifu, KifuSaveFileDialog.FileName)
             End If
             rbFirstKyokumen.Checked = True
         End If

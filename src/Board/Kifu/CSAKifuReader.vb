@@ -151,7 +151,7 @@ Public Class CSAKifuReader
         Debug.Assert(line.StartsWith("PI"))
         Debug.Assert((line.Length - 2) Mod 4 = 0)
 
-        Dim kmochi As ShogiNextMove.Board.Haichi.KomaOchi = New ShogiNextMove.Board.Haichi.KomaOchi()
+        Dim haichi As ShogiNextMove.Board.Haichi.KomaOchi = New ShogiNextMove.Board.Haichi.KomaOchi()
 
         Dim startIndex As Integer = 2
         Do While startIndex + 4 <= line.Length
@@ -164,12 +164,12 @@ Public Class CSAKifuReader
 
             Dim komaName As String = line.Substring(startIndex + 2, 2)
             Dim komaValue As Byte = _CSAKifuUtil.KomaNameToValue(komaName)
-            kmochi.AppendKoma(masu.Col, masu.Row, komaValue)
+            haichi.AppendKoma(masu.Col, masu.Row, komaValue)
 
             startIndex += 4
         Loop
 
-        _firstKyokumen.Initialize(kmochi)
+        _firstKyokumen.Initialize(haichi)
     End Sub
 
     ''' <summary>

@@ -17,7 +17,7 @@ Public Class CSAKifuWriter
     ''' デフォルトの初期局面なら初期局面の書き込みを飛ばす。
     ''' </remarks>
     Public Function MakeKifuCSAString(ByVal kifu As Kifu) As String
-        ' Remarks: With no positions, only the version and name lines are written, with no turn
+        ' With no positions, only the version and name lines are written, with no turn
         ' line.
         _kifu = kifu
         If 0 < kifu.KyokumenList.Count Then

@@ -80,11 +80,11 @@ Public Class Kifu
         Me.TimeList.Add(thinkTime)
     End Sub
 
-    Public Sub InitializeBoard(ByVal _currentkyokumen As Kyokumen)
+    Public Sub InitializeBoard(ByVal currentKyokumen As Kyokumen)
         ' Clears positions only. MoveList and TimeList are untouched, so this must run before any
         ' move is added.
         Me._kyokumenList.Clear()
-        Me._kyokumenList.Add(New Kyokumen(_currentkyokumen))
+        Me._kyokumenList.Add(New Kyokumen(currentKyokumen))
     End Sub
 
 End Class

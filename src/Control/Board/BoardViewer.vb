@@ -77,7 +77,7 @@ Namespace Control.Board
                 _isBoardViewRotated = value
                 ' The screen is not redrawn here. MakeBaseBitmap and DrawCurrentBitmap must follow
                 ' for the rotation to show.
-                imageLoader.SetBoardBiewRotated(_isBoardViewRotated)
+                imageLoader.SetBoardViewRotated(_isBoardViewRotated)
             End Set
         End Property
         Private _isBoardViewRotated As Boolean
@@ -92,20 +92,20 @@ Namespace Control.Board
             _baseBitmap = New Bitmap(Me.Width, Me.Height)
             Dim g As Graphics = Graphics.FromImage(_baseBitmap)
 
-            Dim goteKomadaiClipingRect As New Rectangle(0, 0, goteKomadaiRect.Width, goteKomadaiRect.Height)
-            Dim boardClipingRect As New Rectangle(0, 0, imageLoader.BoardBitmap.Width, imageLoader.BoardBitmap.Height)
+            Dim goteKomadaiClippingRect As New Rectangle(0, 0, goteKomadaiRect.Width, goteKomadaiRect.Height)
+            Dim boardClippingRect As New Rectangle(0, 0, imageLoader.BoardBitmap.Width, imageLoader.BoardBitmap.Height)
 
-            g.DrawImage(imageLoader.BoardBitmap, goteKomadaiRect, goteKomadaiClipingRect, GraphicsUnit.Pixel)
-            g.DrawImage(imageLoader.BoardBitmap, senteKomadaiRect, goteKomadaiClipingRect, GraphicsUnit.Pixel)
-            g.DrawImage(imageLoader.BoardBitmap, boardRect, boardClipingRect, GraphicsUnit.Pixel)
-            Dim komabackClippingRect As Rectangle
+            g.DrawImage(imageLoader.BoardBitmap, goteKomadaiRect, goteKomadaiClippingRect, GraphicsUnit.Pixel)
+            g.DrawImage(imageLoader.BoardBitmap, senteKomadaiRect, goteKomadaiClippingRect, GraphicsUnit.Pixel)
+            g.DrawImage(imageLoader.BoardBitmap, boardRect, boardClippingRect, GraphicsUnit.Pixel)
+            Dim komabakoClippingRect As Rectangle
             If KomabakoVisible Then
-                komabackClippingRect = New Rectangle(0, 0, KomabakoRect.Width, KomabakoRect.Height)
-                g.DrawImage(imageLoader.BoardBitmap, KomabakoRect, komabackClippingRect, GraphicsUnit.Pixel)
+                komabakoClippingRect = New Rectangle(0, 0, KomabakoRect.Width, KomabakoRect.Height)
+                g.DrawImage(imageLoader.BoardBitmap, KomabakoRect, komabakoClippingRect, GraphicsUnit.Pixel)
             End If
 
             Dim masuBitmap As Bitmap = imageLoader.MasuBitmap
-            g.DrawImage(masuBitmap, boardRect, boardClipingRect, GraphicsUnit.Pixel)
+            g.DrawImage(masuBitmap, boardRect, boardClippingRect, GraphicsUnit.Pixel)
 
             g.Dispose()
         End Sub
@@ -323,7 +323,7 @@ Namespace Control.Board
             ' moving kind 8 into a hand, and on a drop onto a square holding kind 8. As a side
             ' effect, a drop onto a komadai rewrites MovingKoma to the hand value of that side,
             ' with 16 added for gote.
-            Dim ol As ShogiNextMove.Board.KomaLocation
+            Dim toLocation As ShogiNextMove.Board.KomaLocation
             Dim komaValue As Byte
             komaValue = moveKomaInfo.MovingKoma
 
@@ -333,27 +333,27 @@ Namespace Control.Board
             Dim masu As ShogiNextMove.Board.Koma
 
             If boardRect.Contains(p) Then
-                ol = GetKomaPosition(p)
-                If ol.Equals(moveKomaInfo.From) Then
+                toLocation = GetKomaPosition(p)
+                If toLocation.Equals(moveKomaInfo.From) Then
                     Return Nothing
                 End If
 
             ElseIf goteKomadaiRect.Contains(p) Then
-                ol = ShogiNextMove.Board.KomaLocation.Mochigoma()
+                toLocation = ShogiNextMove.Board.KomaLocation.Mochigoma()
                 komaValue = ShogiNextMove.Board.KomaUtil.CapturedKomaKind(moveKomaInfo.MovingKoma) + ShogiNextMove.Board.Koma.GOTE
                 If goteKomadaiRect.Contains(moveKomaInfo.MouseDownPt) Then
                     Return Nothing
                 End If
 
             ElseIf senteKomadaiRect.Contains(p) Then
-                ol = ShogiNextMove.Board.KomaLocation.Mochigoma()
+                toLocation = ShogiNextMove.Board.KomaLocation.Mochigoma()
                 komaValue = ShogiNextMove.Board.KomaUtil.CapturedKomaKind(moveKomaInfo.MovingKoma)
                 If senteKomadaiRect.Contains(moveKomaInfo.MouseDownPt) Then
                     Return Nothing
                 End If
 
             ElseIf KomabakoVisible AndAlso KomabakoRect.Contains(p) Then
-                ol = ShogiNextMove.Board.KomaLocation.KomaBako()
+                toLocation = ShogiNextMove.Board.KomaLocation.KomaBako()
                 If KomabakoRect.Contains(moveKomaInfo.MouseDownPt) Then
                     Return Nothing
                 End If
@@ -363,11 +363,11 @@ Namespace Control.Board
             End If
 
             ' Kind 8 never goes into a hand.
-            If ol.IsMochigoma AndAlso ShogiNextMove.Board.KomaUtil.KomaKindGyokuToOu(komaValue) = ShogiNextMove.Board.Koma.C_OU Then
+            If toLocation.IsMochigoma AndAlso ShogiNextMove.Board.KomaUtil.KomaKindGyokuToOu(komaValue) = ShogiNextMove.Board.Koma.C_OU Then
                 Return Nothing
             End If
-            If ol.IsMasu Then
-                masu = kyokumen.GetMasu(ol)
+            If toLocation.IsMasu Then
+                masu = kyokumen.GetMasu(toLocation)
                 ' A drop onto a square holding kind 8 is refused.
                 If masu.KomaKindGyokuToOu() = ShogiNextMove.Board.Koma.C_OU Then
                     Return Nothing
@@ -375,7 +375,7 @@ Namespace Control.Board
             End If
 
             moveKomaInfo.MovingKoma = komaValue
-            Return ol
+            Return toLocation
 
         End Function
 
@@ -515,8 +515,8 @@ Namespace Control.Board
                     moveKomaInfo.MovingKomaPrevRect = moveKomaInfo.MovingKomaRect
                     ' Invalidation happens only when part of the union lies inside the client
                     ' area. Otherwise the flag stays False, so the next move is not blocked.
-                    Dim clone As Rectangle = Rectangle.Intersect(moveKomaInfo.InvalidRect, ClientRectangle)
-                    If 0 < clone.Width AndAlso 0 < clone.Height Then
+                    Dim visibleRect As Rectangle = Rectangle.Intersect(moveKomaInfo.InvalidRect, ClientRectangle)
+                    If 0 < visibleRect.Width AndAlso 0 < visibleRect.Height Then
                         moveKomaInfo.IsMovingInvalidate = True
                         Invalidate(moveKomaInfo.InvalidRect)
                     End If
