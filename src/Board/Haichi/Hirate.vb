@@ -8,7 +8,7 @@ Namespace Board.Haichi
         Public Sub New()
             Dim backRank As Byte() = {Koma.C_KYO, Koma.C_KEI, Koma.C_GIN, Koma.C_KIN, 0, Koma.C_KIN, Koma.C_GIN, Koma.C_KEI, Koma.C_KYO}
             For col As Integer = 1 To 9
-                Me(col, 1) = CByte(backRank(col - 1) + Koma.GOTE)
+                Me(col, 1) = backRank(col - 1) + Koma.GOTE
                 Me(col, 3) = Koma.GOTE_FU
                 Me(col, 7) = Koma.SENTE_FU
                 Me(col, 9) = backRank(col - 1)
